@@ -246,7 +246,9 @@ Public Class Form2
                 ' Set before wybierz because the computer's move runs synchronously inside this
                 ' call.
                 blokada = True
-                wybierz()
+                ' The computer moves only while a point is free; kONIECGRY counts them into Me.Text.
+                kONIECGRY()
+                If Me.Text <> 0 Then wybierz()
 
             End If
             kONIECGRY()
@@ -277,9 +279,10 @@ Public Class Form2
                 blokada = False
                 Me.BackColor = kolorgracza1
             Else
-                ' Me.Text holds the count from the last kONIECGRY run, which may not yet include
-                ' the dots placed this turn. At "1" the computer does not move again.
-                If Me.Text = 1 Then
+                ' kONIECGRY counts the free points into Me.Text; at "0" the computer does not move
+                ' again.
+                kONIECGRY()
+                If Me.Text = 0 Then
                     'Żeby mi nie wyskakiwal maly bug
                 Else
                     wybierz()

@@ -1,0 +1,6 @@
+''' <summary>
+''' Bajty odebrane przez gniazdo w GraSieciowa.
+''' </summary>
+Public Structure SentOrReceivedData
+    Public ActualBytes As Byte()
+End Structure

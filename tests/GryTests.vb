@@ -1,0 +1,150 @@
+''' <summary>
+''' Gry przy jednym ekranie, uruchamiane tak, jak łączy je program: od formy głównej My.Application.
+''' </summary>
+<Collection("Formy")>
+Public Class GryTests
+
+    Private Shared Function Menu() As Form
+        Dim typ = GetType(menuForm).Assembly.GetType("Trojkaty_gra.My.MyApplication")
+        Dim app = Activator.CreateInstance(typ, True)
+        typ.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app, Nothing)
+        Return CType(typ.GetProperty("MainForm", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(app), Form)
+    End Function
+
+    Private Shared Sub Czekaj(warunek As Func(Of Boolean))
+        Dim koniec = DateTime.Now.AddSeconds(30)
+        Do Until warunek() OrElse DateTime.Now > koniec
+            Application.DoEvents()
+        Loop
+        Assert.True(warunek())
+    End Sub
+
+    Private Shared Sub Kliknij(forma As Form, nazwa As String)
+        CType(forma.Controls.Find(nazwa, True)(0), Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Z menu przez formę wielkości do nowej gry o wybranych wymiarach, gotowej do gry.</summary>
+    Private Shared Function NowaGra(Of T As Form)(przycisk As String, szer As Integer, wys As Integer) As T
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim m = Menu()
+        m.Show()
+        Kliknij(m, przycisk)
+        Dim w = Application.OpenForms.Cast(Of Form)().First(Function(f) f.Visible AndAlso f.Name.StartsWith("wielkosc"))
+        CType(w.Controls.Find("NumericUpDown1", True)(0), NumericUpDown).Value = szer
+        CType(w.Controls.Find("NumericUpDown2", True)(0), NumericUpDown).Value = wys
+        Kliknij(w, "Button1")
+        Assert.False(w.Visible)
+        Dim gra = Application.OpenForms.OfType(Of T)().Last()
+        Czekaj(Function() gra.Controls.Find("Panel_glowny", True)(0).Enabled)
+        Return gra
+    End Function
+
+    Private Shared Sub Postaw(gra As Form, szer As Integer, wys As Integer)
+        Dim pole = gra.Controls.Find("panL_" & szer & "^" & wys & "^", True)(0)
+        Assert.True(pole.Enabled)
+        GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pole, New Object() {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Wynik(gra As Form) As String
+        Dim panel = gra.Controls.Find("Panel2", True)(0)
+        Return If(panel.Visible, gra.Controls.Find("Label2", True)(0).Text, Nothing)
+    End Function
+
+    <Fact>
+    Public Sub Start_pokazuje_menu_a_menu_otwiera_formy_wielkosci()
+        Dim m = Menu()
+        Assert.IsType(Of menuForm)(m)
+        m.Show()
+        Kliknij(m, "Button1")
+        Assert.False(m.Visible)
+        Dim w = Application.OpenForms.OfType(Of wielkosc1)().Single()
+        Assert.True(w.Visible)
+        w.Close()
+        Assert.True(m.Visible)
+        Kliknij(m, "Button2")
+        Assert.False(m.Visible)
+        Application.OpenForms.OfType(Of wielkosc2)().Single().Close()
+        Assert.True(m.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Gra_dwoch_graczy_ma_wybrane_wymiary_i_kolory()
+        Dim gra = NowaGra(Of Form1)("Button1", 4, 3)
+        Assert.Equal(4, gra.szerokosc)
+        Assert.Equal(3, gra.wysokosc)
+        Assert.Equal(Color.Green, gra.BackColor)
+        Postaw(gra, 0, 0)
+        Assert.Equal(Color.Red, gra.BackColor)
+        Assert.Equal("11", gra.Text)
+        gra.Close()
+        Dim w = Application.OpenForms.OfType(Of wielkosc1)().Single()
+        Assert.True(w.Visible)
+        Kliknij(w, "Button1")
+        Dim druga = Application.OpenForms.OfType(Of Form1)().Last()
+        Assert.NotSame(gra, druga)
+        Czekaj(Function() druga.Controls.Find("Panel_glowny", True)(0).Enabled)
+        Assert.True(druga.Controls.Find("panL_0^0^", True)(0).Enabled)
+        druga.Close()
+        w.Close()
+    End Sub
+
+    Private Shared Sub Zagraj(gra As Form, ruchy As String)
+        For Each r In ruchy.Split(" "c)
+            Postaw(gra, Val(r(0)), Val(r(1)))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Czerwona kropka (2, 2) w korytarzu zielonych otwartym na dół planszy nie jest zdobyta i ruch
+    ''' przechodzi; gdy zielony zamknie korytarz na (2, 4), zdobywa kropkę z pustym polem (2, 3) i
+    ''' rusza się dalej.
+    ''' </summary>
+    <Fact>
+    Public Sub Okrazenie_zdobywa_tylko_zamkniety_obszar_i_zatrzymuje_ruch()
+        Dim gra = NowaGra(Of Form1)("Button1", 5, 5)
+        Zagraj(gra, "21 22 12 00 32 40 13 04 33")
+        Assert.Equal(Color.Red, gra.BackColor)
+        Zagraj(gra, "44 24")
+        Assert.Equal(Color.Green, gra.BackColor)
+        Assert.Equal("13", gra.Text)
+        Assert.False(gra.Controls.Find("panL_2^3^", True)(0).Enabled)
+        gra.Close()
+        Application.OpenForms.OfType(Of wielkosc1)().Single().Close()
+    End Sub
+
+    <Theory>
+    <InlineData(3, 3, "01 11 21 00 10 22 12 20 02", "Zwyciężył gracz pierwszy!")>
+    <InlineData(3, 3, "00 01 11 21 22 10 02 12 20", "Zwyciężył gracz drugi!")>
+    <InlineData(1, 1, "00", "Remis!")>
+    Public Sub Pelna_plansza_pokazuje_wynik(szer As Integer, wys As Integer, ruchy As String, tekst As String)
+        Dim gra = NowaGra(Of Form1)("Button1", szer, wys)
+        Zagraj(gra, ruchy)
+        Assert.Equal(tekst, Wynik(gra))
+        Kliknij(gra, "Button1")
+        Dim w = Application.OpenForms.OfType(Of wielkosc1)().Single()
+        Assert.True(w.Visible)
+        w.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Komputer_odpowiada_na_wolnym_polu()
+        Dim gra = NowaGra(Of Form2)("Button2", 5, 5)
+        Postaw(gra, 2, 2)
+        Assert.Equal("23", gra.Text)
+        Assert.Equal(Color.Green, gra.BackColor)
+        gra.Close()
+        Application.OpenForms.OfType(Of wielkosc2)().Single().Close()
+    End Sub
+
+    ''' <summary>Ostatnie wolne pole zajęte przez gracza kończy grę; komputer nie ma już ruchu.</summary>
+    <Fact>
+    Public Sub Gra_z_komputerem_konczy_sie_wynikiem()
+        Dim gra = NowaGra(Of Form2)("Button2", 1, 1)
+        Postaw(gra, 0, 0)
+        Assert.Equal("Remis!", Wynik(gra))
+        Kliknij(gra, "Button1")
+        Application.OpenForms.OfType(Of wielkosc2)().Single().Close()
+    End Sub
+End Class
