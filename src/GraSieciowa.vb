@@ -422,6 +422,8 @@ Public Class GraSieciowa
         If granaczas = True Then
             Timer2.Start()
         End If
+        Panel5.Visible = True
+        Timer1.Start()
 
     End Sub
 

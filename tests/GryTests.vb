@@ -4,14 +4,14 @@
 <Collection("Formy")>
 Public Class GryTests
 
-    Private Shared Function Menu() As Form
+    Friend Shared Function Menu() As Form
         Dim typ = GetType(menuForm).Assembly.GetType("Trojkaty_gra.My.MyApplication")
         Dim app = Activator.CreateInstance(typ, True)
         typ.GetMethod("OnCreateMainForm", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app, Nothing)
         Return CType(typ.GetProperty("MainForm", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(app), Form)
     End Function
 
-    Private Shared Sub Czekaj(warunek As Func(Of Boolean))
+    Friend Shared Sub Czekaj(warunek As Func(Of Boolean))
         Dim koniec = DateTime.Now.AddSeconds(30)
         Do Until warunek() OrElse DateTime.Now > koniec
             Application.DoEvents()
@@ -19,7 +19,7 @@ Public Class GryTests
         Assert.True(warunek())
     End Sub
 
-    Private Shared Sub Kliknij(forma As Form, nazwa As String)
+    Friend Shared Sub Kliknij(forma As Form, nazwa As String)
         CType(forma.Controls.Find(nazwa, True)(0), Button).PerformClick()
         Application.DoEvents()
     End Sub
@@ -40,8 +40,8 @@ Public Class GryTests
         Return gra
     End Function
 
-    Private Shared Sub Postaw(gra As Form, szer As Integer, wys As Integer)
-        Dim pole = gra.Controls.Find("panL_" & szer & "^" & wys & "^", True)(0)
+    Friend Shared Sub Postaw(gra As Form, szer As Integer, wys As Integer, Optional przedrostek As String = "panL_")
+        Dim pole = gra.Controls.Find(przedrostek & szer & "^" & wys & "^", True)(0)
         Assert.True(pole.Enabled)
         GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pole, New Object() {EventArgs.Empty})
         Application.DoEvents()
