@@ -403,8 +403,8 @@ Public Class Form1
 
             ' The cell panels are child controls lying over Panel_glowny. Both end cells are
             ' hidden, and DoEvents lets that area repaint before the line is drawn where they
-            ' were; the circles replace the dots the hidden panels showed. Drawing through
-            ' CreateGraphics is not retained, so any repaint of Panel_glowny erases it.
+            ' were; the circles replace the dots the hidden panels showed. The pairs are kept in
+            ' listaLiniwszystkich, from which Panel_glowny_Paint redraws them on every repaint.
             nastawienielinivector(i).Item1.Visible = False
             nastawienielinivector(i).Item2.Visible = False
             Application.DoEvents()
@@ -414,6 +414,7 @@ Public Class Form1
             g.FillEllipse(sb, New Rectangle(nastawienielinivector(i).Item1.Location.X + 5, nastawienielinivector(i).Item1.Location.Y + 5, 10, 10))
             g.FillEllipse(sb, New Rectangle(nastawienielinivector(i).Item2.Location.X + 5, nastawienielinivector(i).Item2.Location.Y + 5, 10, 10))
         Next
+        listaLiniwszystkich.AddRange(nastawienielinivector)
     End Sub
     ''' <summary>
     ''' Decides which enemy groups are enclosed by the mover's dots. Each group is flood-filled
@@ -688,8 +689,8 @@ Public Class Form1
         Return listabrzegowa
     End Function
 
-    Private Sub Panel_glowny_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs)
-        Dim g As Graphics = Panel_glowny.CreateGraphics
+    Private Sub Panel_glowny_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles Panel_glowny.Paint
+        Dim g As Graphics = e.Graphics
         '-----------------------------
         For i As Integer = 0 To listaLiniwszystkich.Count - 1
 

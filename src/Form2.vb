@@ -339,8 +339,8 @@ Public Class Form2
             kol = kolorgracza2
         End If
 
-        ' Drawing through CreateGraphics is not kept, so any later repaint of Panel_glowny erases
-        ' it.
+        ' Drawing through CreateGraphics is not kept, so the pairs also go to listaLiniwszystkich,
+        ' from which Panel_glowny_Paint redraws them on every repaint.
         Dim Gr As Graphics = Panel_glowny.CreateGraphics()
         ' prostowanie listy
         Dim pane2 As New List(Of DoubleBufferPanel)
@@ -454,6 +454,7 @@ Public Class Form2
             Gr.FillEllipse(sb, New Rectangle(tupleList(i).Item1.Location.X + 5, tupleList(i).Item1.Location.Y + 5, 10, 10))
             Gr.FillEllipse(sb, New Rectangle(tupleList(i).Item2.Location.X + 5, tupleList(i).Item2.Location.Y + 5, 10, 10))
         Next
+        listaLiniwszystkich.AddRange(tupleList)
     End Sub
     ''' <summary>
     ''' Grows each group by orthogonal neighbours that are not listaprzeciwnika dots, repeating
@@ -749,9 +750,9 @@ Public Class Form2
         Next
         Return Listabrzegi
     End Function
-    Private Sub Panel_glowny_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub Panel_glowny_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel_glowny.Paint
 
-        Dim Gr As Graphics = Panel_glowny.CreateGraphics()
+        Dim Gr As Graphics = e.Graphics
         For i = 0 To listaLiniwszystkich.Count - 1 Step 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False

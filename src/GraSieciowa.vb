@@ -775,6 +775,7 @@ Public Class GraSieciowa
             g.FillEllipse(MyBrush, New Rectangle(listaLiniwszystkich(i).Item2.Location.X + 5, listaLiniwszystkich(i).Item2.Location.Y + 5, 10, 10))
 
         Next
+        Me.listaLiniwszystkich.AddRange(listaLiniwszystkich)
 
     End Sub
 
@@ -1013,8 +1014,8 @@ Public Class GraSieciowa
         Return listaBrzegowa
     End Function
 
-    Private Sub Panel_glowny_Paint(sender As Object, e As PaintEventArgs)
-        Dim g As Graphics = Panel_glowny.CreateGraphics()
+    Private Sub Panel_glowny_Paint(sender As Object, e As PaintEventArgs) Handles Panel_glowny.Paint
+        Dim g As Graphics = e.Graphics
         For i = 0 To listaLiniwszystkich.Count - 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False

@@ -47,6 +47,15 @@ Public Class GryTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Maluje Panel_glowny, co wywołuje jego Paint, i zwraca kolor punktu (x, y).</summary>
+    Friend Shared Function Piksel(gra As Form, x As Integer, y As Integer) As Integer
+        Dim panel = gra.Controls.Find("Panel_glowny", True)(0)
+        Using b As New Bitmap(panel.Width, panel.Height)
+            panel.DrawToBitmap(b, New Rectangle(0, 0, panel.Width, panel.Height))
+            Return b.GetPixel(x, y).ToArgb()
+        End Using
+    End Function
+
     Private Shared Function Wynik(gra As Form) As String
         Dim panel = gra.Controls.Find("Panel2", True)(0)
         Return If(panel.Visible, gra.Controls.Find("Label2", True)(0).Text, Nothing)
@@ -99,7 +108,7 @@ Public Class GryTests
     ''' <summary>
     ''' Czerwona kropka (2, 2) w korytarzu zielonych otwartym na dół planszy nie jest zdobyta i ruch
     ''' przechodzi; gdy zielony zamknie korytarz na (2, 4), zdobywa kropkę z pustym polem (2, 3) i
-    ''' rusza się dalej.
+    ''' rusza się dalej. Obrys zostaje na planszy po kolejnym ruchu.
     ''' </summary>
     <Fact>
     Public Sub Okrazenie_zdobywa_tylko_zamkniety_obszar_i_zatrzymuje_ruch()
@@ -110,6 +119,8 @@ Public Class GryTests
         Assert.Equal(Color.Green, gra.BackColor)
         Assert.Equal("13", gra.Text)
         Assert.False(gra.Controls.Find("panL_2^3^", True)(0).Enabled)
+        Zagraj(gra, "10")
+        Assert.Equal(Color.Green.ToArgb(), Piksel(gra, 80, 140))
         gra.Close()
         Application.OpenForms.OfType(Of wielkosc1)().Single().Close()
     End Sub

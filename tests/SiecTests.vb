@@ -208,7 +208,10 @@ Public Class SiecTests
         End Using
     End Sub
 
-    ''' <summary>Dołączający czeka na ruch gospodarza; gospodarz, który okrąży kropkę, rusza się dalej.</summary>
+    ''' <summary>
+    ''' Dołączający czeka na ruch gospodarza; gospodarz, który okrąży kropkę, rusza się dalej, a obrys
+    ''' zostaje po kolejnym ruchu.
+    ''' </summary>
     <Fact>
     Public Sub Dolaczenie_do_gry_wymienia_ksywki_a_ruchy_gospodarza_przychodza()
         Using p As New Przeciwnik
@@ -232,6 +235,8 @@ Public Class SiecTests
             Assert.Equal(Color.Green, gra.BackColor)
             Ruch(gra, "7565", 1, 2)
             Assert.Equal(Color.Green, gra.BackColor)
+            Ruch(gra, "7565", 3, 3)
+            Assert.Equal(Color.Green.ToArgb(), GryTests.Piksel(gra, 60, 60))
             Zamknij(gra)
         End Using
     End Sub
