@@ -146,6 +146,9 @@ Public Class Form1
 
 
             g.FillEllipse(sb, New Rectangle(5, 5, 10, 10))
+            g.Dispose()
+            p.Dispose()
+            sb.Dispose()
             CType(sender, Panel).BackgroundImage = bit
             CType(sender, Panel).Enabled = False
             testOkrazenia()
@@ -160,6 +163,9 @@ Public Class Form1
             g.DrawLine(p, 0, 10, 20, 10)
 
             g.FillEllipse(sb, New Rectangle(5, 5, 10, 10))
+            g.Dispose()
+            p.Dispose()
+            sb.Dispose()
             CType(sender, Panel).BackgroundImage = bit
             CType(sender, Panel).Enabled = False
             testOkrazenia()
@@ -402,18 +408,22 @@ Public Class Form1
         For i As Integer = 0 To nastawienielinivector.Count - 1
 
             ' The cell panels are child controls lying over Panel_glowny. Both end cells are
-            ' hidden, and DoEvents lets that area repaint before the line is drawn where they
-            ' were; the circles replace the dots the hidden panels showed. The pairs are kept in
-            ' listaLiniwszystkich, from which Panel_glowny_Paint redraws them on every repaint.
+            ' hidden, and Update repaints that area, without running queued clicks, before the
+            ' line is drawn where they were; the circles replace the dots the hidden panels showed.
+            ' The pairs are kept in listaLiniwszystkich, from which Panel_glowny_Paint redraws them
+            ' on every repaint.
             nastawienielinivector(i).Item1.Visible = False
             nastawienielinivector(i).Item2.Visible = False
-            Application.DoEvents()
+            Panel_glowny.Update()
             Dim p As New Pen(kolor, 2)
             g.DrawLine(p, nastawienielinivector(i).Item1.Location.X + 10, nastawienielinivector(i).Item1.Location.Y + 10, nastawienielinivector(i).Item2.Location.X + 10, nastawienielinivector(i).Item2.Location.Y + 10)
             Dim sb As New SolidBrush(kolor)
             g.FillEllipse(sb, New Rectangle(nastawienielinivector(i).Item1.Location.X + 5, nastawienielinivector(i).Item1.Location.Y + 5, 10, 10))
             g.FillEllipse(sb, New Rectangle(nastawienielinivector(i).Item2.Location.X + 5, nastawienielinivector(i).Item2.Location.Y + 5, 10, 10))
+            p.Dispose()
+            sb.Dispose()
         Next
+        g.Dispose()
         listaLiniwszystkich.AddRange(nastawienielinivector)
     End Sub
     ''' <summary>
@@ -696,13 +706,15 @@ Public Class Form1
 
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False
-            Application.DoEvents()
+            Panel_glowny.Update()
             Dim p As New Pen(listaLiniwszystkich(i).Item3, 2)
             g.DrawLine(p, listaLiniwszystkich(i).Item1.Location.X + 10, listaLiniwszystkich(i).Item1.Location.Y + 10, listaLiniwszystkich(i).Item2.Location.X + 10, listaLiniwszystkich(i).Item2.Location.Y + 10)
 
             Dim sb As New SolidBrush(listaLiniwszystkich(i).Item3)
             g.FillEllipse(sb, New Rectangle(listaLiniwszystkich(i).Item1.Location.X + 5, listaLiniwszystkich(i).Item1.Location.Y + 5, 10, 10))
             g.FillEllipse(sb, New Rectangle(listaLiniwszystkich(i).Item2.Location.X + 5, listaLiniwszystkich(i).Item2.Location.Y + 5, 10, 10))
+            p.Dispose()
+            sb.Dispose()
         Next
     End Sub
 

@@ -119,8 +119,7 @@ Public Class Form2
     End Sub
     'Gracz
     Sub pan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' blokada is True while the computer moves. rysujLinie calls Application.DoEvents, which
-        ' can deliver a queued click in the middle of the computer's turn.
+        ' blokada is True while the computer moves; a click then places nothing.
         If Not blokada Then
 
 
@@ -133,6 +132,9 @@ Public Class Form2
             g.DrawLine(Pen1, 10, 0, 10, 20)
             g.DrawLine(Pen1, 0, 10, 20, 10)
             g.FillEllipse(sb, New Rectangle(5, 5, 10, 10))
+            g.Dispose()
+            Pen1.Dispose()
+            sb.Dispose()
             DirectCast(sender, Panel).BackgroundImage = bit
             ' A disabled panel can't be clicked again and no longer counts as free in kONIECGRY.
             DirectCast(sender, Panel).Enabled = False
@@ -318,6 +320,9 @@ Public Class Form2
         g.DrawLine(Pen1, 10, 0, 10, 20)
         g.DrawLine(Pen1, 0, 10, 20, 10)
         g.FillEllipse(sb, New Rectangle(5, 5, 10, 10))
+        g.Dispose()
+        Pen1.Dispose()
+        sb.Dispose()
         pan.BackgroundImage = bit
         pan.Enabled = False
 
@@ -443,9 +448,9 @@ Public Class Form2
             ' visible.
             tupleList(i).Item1.Visible = False
             tupleList(i).Item2.Visible = False
-            ' Lets the hidden panels repaint before drawing. Otherwise that repaint could paint
-            ' over the new line.
-            Application.DoEvents()
+            ' Repaints the hidden panels' area before drawing, without running queued clicks.
+            ' Otherwise that repaint could paint over the new line.
+            Panel_glowny.Update()
             Dim Pen As New Pen(kol, 2)
             ' +10 is the centre of a 20x20 panel. The ellipse at +5 with size 10 matches the dot
             ' drawn inside the panel bitmap.
@@ -453,7 +458,10 @@ Public Class Form2
             Dim sb As New SolidBrush(kol)
             Gr.FillEllipse(sb, New Rectangle(tupleList(i).Item1.Location.X + 5, tupleList(i).Item1.Location.Y + 5, 10, 10))
             Gr.FillEllipse(sb, New Rectangle(tupleList(i).Item2.Location.X + 5, tupleList(i).Item2.Location.Y + 5, 10, 10))
+            Pen.Dispose()
+            sb.Dispose()
         Next
+        Gr.Dispose()
         listaLiniwszystkich.AddRange(tupleList)
     End Sub
     ''' <summary>
@@ -756,12 +764,14 @@ Public Class Form2
         For i = 0 To listaLiniwszystkich.Count - 1 Step 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False
-            Application.DoEvents()
+            Panel_glowny.Update()
             Dim Pen As New Pen(listaLiniwszystkich(i).Item3, 2)
             Gr.DrawLine(Pen, listaLiniwszystkich(i).Item1.Location.X + 10, listaLiniwszystkich(i).Item1.Location.Y + 10, listaLiniwszystkich(i).Item2.Location.X + 10, listaLiniwszystkich(i).Item2.Location.Y + 10)
             Dim sb As New SolidBrush(listaLiniwszystkich(i).Item3)
             Gr.FillEllipse(sb, New Rectangle(listaLiniwszystkich(i).Item1.Location.X + 5, listaLiniwszystkich(i).Item1.Location.Y + 5, 10, 10))
             Gr.FillEllipse(sb, New Rectangle(listaLiniwszystkich(i).Item2.Location.X + 5, listaLiniwszystkich(i).Item2.Location.Y + 5, 10, 10))
+            Pen.Dispose()
+            sb.Dispose()
         Next
     End Sub
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -246,6 +246,9 @@ Public Class GraSieciowa
 
         'Draw the ellipse onto the graphics area
         g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+        g.Dispose()
+        drawLines.Dispose()
+        MyBrush.Dispose()
 
         dana.BackgroundImage = bit
         dana.Enabled = False
@@ -280,6 +283,9 @@ Public Class GraSieciowa
 
         'Draw the ellipse onto the graphics area
         g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+        g.Dispose()
+        drawLines.Dispose()
+        MyBrush.Dispose()
 
         dana.BackgroundImage = bit
         dana.Enabled = False
@@ -507,6 +513,9 @@ Public Class GraSieciowa
 
                         'Draw the ellipse onto the graphics area
                         g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+                        g.Dispose()
+                        drawLines.Dispose()
+                        MyBrush.Dispose()
 
                         CType(sender, Panel).BackgroundImage = bit
                         CType(sender, Panel).Enabled = False
@@ -533,6 +542,9 @@ Public Class GraSieciowa
 
                         'Draw the ellipse onto the graphics area
                         g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+                        g.Dispose()
+                        drawLines.Dispose()
+                        MyBrush.Dispose()
 
                         CType(sender, Panel).BackgroundImage = bit
                         CType(sender, Panel).Enabled = False
@@ -767,14 +779,17 @@ Public Class GraSieciowa
         For i = 0 To listaLiniwszystkich.Count - 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False
-            Application.DoEvents()
+            Panel_glowny.Update()
             Dim myPen As Pen = New Pen(kolor, 2.0F)
             g.DrawLine(myPen, listaLiniwszystkich(i).Item1.Location.X + 10, listaLiniwszystkich(i).Item1.Location.Y + 10, listaLiniwszystkich(i).Item2.Location.X + 10, listaLiniwszystkich(i).Item2.Location.Y + 10)
             Dim MyBrush As New SolidBrush(kolor)
             g.FillEllipse(MyBrush, New Rectangle(listaLiniwszystkich(i).Item1.Location.X + 5, listaLiniwszystkich(i).Item1.Location.Y + 5, 10, 10))
             g.FillEllipse(MyBrush, New Rectangle(listaLiniwszystkich(i).Item2.Location.X + 5, listaLiniwszystkich(i).Item2.Location.Y + 5, 10, 10))
+            myPen.Dispose()
+            MyBrush.Dispose()
 
         Next
+        g.Dispose()
         Me.listaLiniwszystkich.AddRange(listaLiniwszystkich)
 
     End Sub
@@ -1019,12 +1034,14 @@ Public Class GraSieciowa
         For i = 0 To listaLiniwszystkich.Count - 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False
-            Application.DoEvents()
+            Panel_glowny.Update()
             Dim myPen As Pen = New Pen(listaLiniwszystkich(i).Item3, 2.0F)
             g.DrawLine(myPen, listaLiniwszystkich(i).Item1.Location.X + 10, listaLiniwszystkich(i).Item1.Location.Y + 10, listaLiniwszystkich(i).Item2.Location.X + 10, listaLiniwszystkich(i).Item2.Location.Y + 10)
             Dim MyBrush As New SolidBrush(listaLiniwszystkich(i).Item3)
             g.FillEllipse(MyBrush, New Rectangle(listaLiniwszystkich(i).Item1.Location.X + 5, listaLiniwszystkich(i).Item1.Location.Y + 5, 10, 10))
             g.FillEllipse(MyBrush, New Rectangle(listaLiniwszystkich(i).Item2.Location.X + 5, listaLiniwszystkich(i).Item2.Location.Y + 5, 10, 10))
+            myPen.Dispose()
+            MyBrush.Dispose()
 
         Next
     End Sub
@@ -1124,6 +1141,9 @@ Public Class GraSieciowa
 
                     'Draw the ellipse onto the graphics area
                     g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+                    g.Dispose()
+                    drawLines.Dispose()
+                    MyBrush.Dispose()
 
                     KtoraWybrac.BackgroundImage = bit
                     KtoraWybrac.Enabled = False
@@ -1150,6 +1170,9 @@ Public Class GraSieciowa
 
                     'Draw the ellipse onto the graphics area
                     g.FillEllipse(MyBrush, New Rectangle(5, 5, 10, 10))
+                    g.Dispose()
+                    drawLines.Dispose()
+                    MyBrush.Dispose()
 
                     KtoraWybrac.BackgroundImage = bit
                     KtoraWybrac.Enabled = False

@@ -39,9 +39,8 @@ Public Class mojeAI
 
             ZWROCpANELENAOKOLO(X1, Y1, ListaMozliwosci)
 
-            ' If no neighbour is Enabled, the list is empty and Random.Next throws, because its
-            ' upper bound drops below zero.
-            panelWybrany = ListaMozliwosci(RAN.Next(0, ListaMozliwosci.Count - 1))
+            ' If no neighbour is Enabled, the list is empty and reading it throws.
+            panelWybrany = ListaMozliwosci(RAN.Next(0, ListaMozliwosci.Count))
         Else
 
             Dim kandydaciHard As New List(Of DoubleBufferPanel)
@@ -151,7 +150,7 @@ Public Class mojeAI
                             Dim N1 = 0
                             Dim N2 = 0
                             ' Every Enabled cell is a legal move here. If no cell is Enabled,
-                            ' KoncowaLista is empty and Random.Next throws.
+                            ' KoncowaLista is empty and reading it throws.
                             For x = 0 To ListaWszystkichLokalizacji.Count - 1
                                 For y = 0 To ListaWszystkichLokalizacji(x).Count - 1
                                     If ListaWszystkichLokalizacji(x)(y).Enabled Then
@@ -160,7 +159,7 @@ Public Class mojeAI
                                 Next
                             Next
 
-                            panelWybrany = KoncowaLista(RAN.Next(0, KoncowaLista.Count - 1))
+                            panelWybrany = KoncowaLista(RAN.Next(0, KoncowaLista.Count))
                             Return panelWybrany
 
                         End If
@@ -345,16 +344,15 @@ Public Class mojeAI
         'przechodze pierwsza petle w ktore mam wszytkie panele
         For x = 0 To listagracza.Count - 1
             Dim czypowtorzenia As Boolean = True
+            ' Only a dot that already started a group is skipped. A dot placed in a group as
+            ' someone's neighbour still starts its own, so that its other neighbours join it; the
+            ' merge below then joins the groups, with repeats.
             For i = 0 To listagrup.Count - 1
-                If listagrup(i).Contains(listagracza(x)) Then
+                If listagrup(i)(0) Is listagracza(x) Then
                     czypowtorzenia = False
                     Exit For
                 End If
             Next
-            ' A dot already placed in a group as someone's neighbour starts no group of its own,
-            ' so its other neighbours join only through the merge below. For dots A-B-C in a row:
-            ' A gives {A,B}, B is skipped, C gives {C,B}, and the merge yields {A,B,C,B}, with B
-            ' listed twice.
             If czypowtorzenia Then
                 Dim listabmp As New List(Of DoubleBufferPanel)
 
@@ -389,18 +387,20 @@ Public Class mojeAI
 
         '------CZESC 2 
         For x = 0 To listagrup.Count - 1
-            ' The For bound is read once when the loop starts, so dots appended to group x by
-            ' AddRange in this pass are not scanned again here for further merges.
+            ' Group x moves whole into the first group that shares a dot with it. That group is
+            ' one not scanned yet, so the joining goes on from there.
             For y = 0 To listagrup(x).Count - 1
                 Dim panel As DoubleBufferPanel = listagrup(x)(y)
                 For i = 0 To listagrup.Count - 1
-                    ' The absorbed group is cleared rather than removed, so the indexes i and x
-                    ' stay valid during the scan; empty groups are dropped afterwards.
+                    ' Group x is cleared rather than removed, so the indexes stay valid during the
+                    ' scan; empty groups are dropped afterwards.
                     If i <> x And listagrup(i).Contains(panel) Then ' i to grupa z ktora polaczy x
-                        listagrup(x).AddRange(listagrup(i))
-                        listagrup(i).Clear()
+                        listagrup(i).AddRange(listagrup(x))
+                        listagrup(x).Clear()
+                        Exit For
                     End If
                 Next
+                If listagrup(x).Count = 0 Then Exit For
             Next
         Next
         ' Walked backwards so that RemoveAt does not skip an empty group that follows another.
@@ -464,14 +464,13 @@ Public Class mojeAI
     End Function
     ''' <summary>
     ''' Splits Lista1 by membership in Lista2 into wspolne and wyjatkowe, appending to whatever the
-    ''' caller's lists already hold. Neither list receives the same cell twice. A cell that is in
-    ''' Lista2 and occurs twice in Lista1 goes to wspolne the first time and to wyjatkowe the
-    ''' second, because the first test fails once the cell is already in wspolne.
+    ''' caller's lists already hold. Neither list receives the same cell twice, and a cell that
+    ''' occurs twice in Lista1 goes to one list only.
     ''' </summary>
     Private Sub WspulneIWolne(ByVal Lista1 As List(Of DoubleBufferPanel), ByVal Lista2 As List(Of DoubleBufferPanel), ByVal wspolne As List(Of DoubleBufferPanel), ByVal wyjatkowe As List(Of DoubleBufferPanel))
         For i = 0 To Lista1.Count - 1
-            If Lista2.Contains(Lista1(i)) And Not wspolne.Contains(Lista1(i)) Then
-                wspolne.Add(Lista1(i))
+            If Lista2.Contains(Lista1(i)) Then
+                If Not wspolne.Contains(Lista1(i)) Then wspolne.Add(Lista1(i))
             Else
                 If Not wyjatkowe.Contains(Lista1(i)) Then wyjatkowe.Add(Lista1(i))
             End If
@@ -688,21 +687,21 @@ Public Class mojeAI
                 If listaKropekGracz2.Contains(ListaWszystkichLokalizacji(x1 - 1)(y1)) Or listaKropekGracz1.Contains(ListaWszystkichLokalizacji(x1 - 1)(y1)) Then
                 ElseIf Not ListaWszystkichLokalizacji(x1 - 1)(y1).Enabled Then
 
-                Else
+                ElseIf Not BMP.Contains(ListaWszystkichLokalizacji(x1 - 1)(y1)) Then
                     BMP.Add(ListaWszystkichLokalizacji(x1 - 1)(y1))
                 End If
 
                 If listaKropekGracz2.Contains(ListaWszystkichLokalizacji(x1 + 1)(y1)) Or listaKropekGracz1.Contains(ListaWszystkichLokalizacji(x1 + 1)(y1)) Then
                 ElseIf Not ListaWszystkichLokalizacji(x1 + 1)(y1).Enabled Then
 
-                Else
+                ElseIf Not BMP.Contains(ListaWszystkichLokalizacji(x1 + 1)(y1)) Then
                     BMP.Add(ListaWszystkichLokalizacji(x1 + 1)(y1))
                 End If
 
                 If listaKropekGracz2.Contains(ListaWszystkichLokalizacji(x1)(y1 + 1)) Or listaKropekGracz1.Contains(ListaWszystkichLokalizacji(x1)(y1 + 1)) Then
                 ElseIf Not ListaWszystkichLokalizacji(x1)(y1 + 1).Enabled Then
 
-                Else
+                ElseIf Not BMP.Contains(ListaWszystkichLokalizacji(x1)(y1 + 1)) Then
                     BMP.Add(ListaWszystkichLokalizacji(x1)(y1 + 1))
                 End If
 
@@ -710,13 +709,12 @@ Public Class mojeAI
                     Continue For
                 ElseIf Not ListaWszystkichLokalizacji(x1)(y1 - 1).Enabled Then
 
-                Else
+                ElseIf Not BMP.Contains(ListaWszystkichLokalizacji(x1)(y1 - 1)) Then
                     BMP.Add(ListaWszystkichLokalizacji(x1)(y1 - 1))
                 End If
             Next
-            ' Repeats count here, so a group whose only free cell touches two of its dots is not
-            ' picked. For dots at (5,5), (5,6) and (6,5) with (6,6) as their only free neighbour,
-            ' BMP holds (6,6) twice and the count is 2.
+            ' A cell is counted once, so a group whose only free cell touches two of its dots, as
+            ' (6,6) for dots at (5,5), (5,6) and (6,5), is picked too.
             If BMP.Count = 1 Then
                 potencjalneOkrazenie.AddRange(BMP)
             End If

@@ -108,17 +108,22 @@ Public Class GryTests
     ''' <summary>
     ''' Czerwona kropka (2, 2) w korytarzu zielonych otwartym na dół planszy nie jest zdobyta i ruch
     ''' przechodzi; gdy zielony zamknie korytarz na (2, 4), zdobywa kropkę z pustym polem (2, 3) i
-    ''' rusza się dalej. Obrys zostaje na planszy po kolejnym ruchu.
+    ''' rusza się dalej. Klik w (2, 3), czekający w kolejce, gdy obrys się rysuje, dochodzi dopiero
+    ''' po zdobyciu, do wyłączonego pola. Obrys zostaje na planszy po kolejnym ruchu.
     ''' </summary>
     <Fact>
     Public Sub Okrazenie_zdobywa_tylko_zamkniety_obszar_i_zatrzymuje_ruch()
         Dim gra = NowaGra(Of Form1)("Button1", 5, 5)
         Zagraj(gra, "21 22 12 00 32 40 13 04 33")
         Assert.Equal(Color.Red, gra.BackColor)
-        Zagraj(gra, "44 24")
+        Zagraj(gra, "44")
+        Dim srodek = gra.Controls.Find("panL_2^3^", True)(0)
+        gra.BeginInvoke(Sub() If srodek.Enabled Then Postaw(gra, 2, 3))
+        Zagraj(gra, "24")
         Assert.Equal(Color.Green, gra.BackColor)
         Assert.Equal("13", gra.Text)
-        Assert.False(gra.Controls.Find("panL_2^3^", True)(0).Enabled)
+        Assert.False(srodek.Enabled)
+        Assert.NotEqual(Color.Green.ToArgb(), CType(srodek.BackgroundImage, Bitmap).GetPixel(10, 10).ToArgb())
         Zagraj(gra, "10")
         Assert.Equal(Color.Green.ToArgb(), Piksel(gra, 80, 140))
         gra.Close()
@@ -147,6 +152,30 @@ Public Class GryTests
         Assert.Equal(Color.Green, gra.BackColor)
         gra.Close()
         Application.OpenForms.OfType(Of wielkosc2)().Single().Close()
+    End Sub
+
+    ''' <summary>
+    ''' mojeAI na planszy 6×5 zbudowanej jak w Form2. Grupa gracza, której jedyny wolny bok styka
+    ''' się z dwiema jej kropkami, zostaje zamknięta na tym boku. Łańcuch gracza postawiony od końców
+    ''' ma dwa wolne boki, (1, 0) i (2, 4), więc komputer zamyka pole przy własnej kropce.
+    ''' </summary>
+    <Theory>
+    <InlineData("00 01 10 44", "02 20 54", "11")>
+    <InlineData("00 02 14 01 03 04 22", "11 12 13", "23")>
+    Public Sub Komputer_zamyka_tylko_grupe_z_jednym_wolnym_bokiem(gracz As String, komputer As String, pole As String)
+        Dim plansza As New List(Of List(Of DoubleBufferPanel))
+        For i = -2 To 7
+            plansza.Add(New List(Of DoubleBufferPanel))
+            For j = -2 To 6
+                plansza.Last().Add(New DoubleBufferPanel With {.Name = "panL_" & i & "^" & j & "^", .Enabled = i >= 0 And i < 6 And j >= 0 And j < 5})
+            Next
+        Next
+        Dim kropki = Function(ruchy As String) ruchy.Split(" "c).Select(Function(r) plansza(Val(r(0)) + 2)(Val(r(1)) + 2)).ToList()
+        Dim AI As New mojeAI With {.ListaWszystkichLokalizacji = plansza, .listaKropekGracz1 = kropki(gracz), .listaKropekGracz2 = kropki(komputer)}
+        For Each kropka In AI.listaKropekGracz1.Concat(AI.listaKropekGracz2)
+            kropka.Enabled = False
+        Next
+        Assert.Equal("panL_" & pole(0) & "^" & pole(1) & "^", AI.WybierzPanel().Name)
     End Sub
 
     ''' <summary>Ostatnie wolne pole zajęte przez gracza kończy grę; komputer nie ma już ruchu.</summary>
