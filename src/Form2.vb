@@ -59,9 +59,9 @@ Public Class Form2
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         'Tworzenie planszy 
-        For i = -2 To szerokosc + 1 Step 1
+        For i = -2 To szerokosc + 1
             Dim listapanele As New List(Of DoubleBufferPanel)
-            For j = -2 To wysokosc + 1 Step 1
+            For j = -2 To wysokosc + 1
                 Dim pan As New DoubleBufferPanel
                 Dim PB As New Bitmap(20, 20)
                 Dim Gr As Graphics = Graphics.FromImage(PB)
@@ -152,8 +152,8 @@ Public Class Form2
     ''' </summary>
     Sub kONIECGRY()
         Dim punkty As Integer = 0
-        For i = 0 To listaLokalizacji.Count - 1 Step 1
-            For j = 0 To listaLokalizacji(i).Count - 1 Step 1
+        For i = 0 To listaLokalizacji.Count - 1
+            For j = 0 To listaLokalizacji(i).Count - 1
                 If listaLokalizacji(i)(j).Enabled Then
                     punkty = punkty + 1
                 Else
@@ -352,7 +352,7 @@ Public Class Form2
 
         ' Regions can hold the same panel twice after grupuj merges groups, so duplicates are
         ' dropped first.
-        For i = 0 To pane.Count - 1 Step 1
+        For i = 0 To pane.Count - 1
             If Not pane2.Contains(pane(i)) Then
                 pane2.Add(pane(i))
             End If
@@ -361,11 +361,11 @@ Public Class Form2
         Dim listapanele As New List(Of DoubleBufferPanel)
         ' Gathers the capturer's dots orthogonally next to the region. These form the outline, and
         ' a dot may appear more than once.
-        For i = 0 To pane2.Count - 1 Step 1
+        For i = 0 To pane2.Count - 1
             Dim x As Integer = 0
             Dim y As Integer = 0
-            For j = 0 To listaLokalizacji.Count - 1 Step 1
-                For k = 0 To listaLokalizacji(j).Count - 1 Step 1
+            For j = 0 To listaLokalizacji.Count - 1
+                For k = 0 To listaLokalizacji(j).Count - 1
                     If listaLokalizacji(j)(k).Name = pane2(i).Name Then
                         x = j
                         y = k
@@ -388,12 +388,12 @@ Public Class Form2
                 listapanele.Add(listaLokalizacji(x)(y - 1))
             End If
         Next
-        For i = 0 To listapanele.Count - 1 Step 1
+        For i = 0 To listapanele.Count - 1
             If Not listazlapanych.Contains(listapanele(i)) Then
                 Dim x As Integer = 0
                 Dim y As Integer = 0
-                For j = 0 To listaLokalizacji.Count - 1 Step 1
-                    For k = 0 To listaLokalizacji(j).Count - 1 Step 1
+                For j = 0 To listaLokalizacji.Count - 1
+                    For k = 0 To listaLokalizacji(j).Count - 1
                         If listaLokalizacji(j)(k).Name = listapanele(i).Name Then
                             x = j
                             y = k
@@ -443,7 +443,7 @@ Public Class Form2
 
 
 
-        For i = 0 To tupleList.Count - 1 Step 1
+        For i = 0 To tupleList.Count - 1
             ' The two dot panels are hidden so the line drawn on Panel_glowny beneath them is
             ' visible.
             tupleList(i).Item1.Visible = False
@@ -478,11 +478,11 @@ Public Class Form2
             ' Iterates backwards because RemoveAt(i) happens inside the loop, and later indices
             ' must stay valid.
             For i = grupy.Count - 1 To 0 Step -1
-                For k = 0 To grupy(i).Count - 1 Step 1
+                For k = 0 To grupy(i).Count - 1
                     Dim x As Integer = 0
                     Dim y As Integer = 0
-                    For j = 0 To listaLokalizacji.Count - 1 Step 1
-                        For l = 0 To listaLokalizacji(j).Count - 1 Step 1
+                    For j = 0 To listaLokalizacji.Count - 1
+                        For l = 0 To listaLokalizacji(j).Count - 1
                             If listaLokalizacji(j)(l).Name = grupy(i)(k).Name Then
                                 x = j
                                 y = l
@@ -491,7 +491,7 @@ Public Class Form2
                         Next
                     Next
                     Dim tp As Boolean = True
-                    For p = 0 To Listastrefowa.Count - 1 Step 1
+                    For p = 0 To Listastrefowa.Count - 1
                         If Listastrefowa(p).Contains(listaLokalizacji(x - 1)(y)) Or Listastrefowa(p).Contains(listaLokalizacji(x + 1)(y)) Or Listastrefowa(p).Contains(listaLokalizacji(x)(y - 1)) Or Listastrefowa(p).Contains(listaLokalizacji(x)(y + 1)) Then
                             tp = False
                             ' After removal the inner Exit For leaves the p loop. The Else below
@@ -576,9 +576,9 @@ Public Class Form2
     Private Function grupuj(ByRef listagracza As List(Of DoubleBufferPanel)) As List(Of List(Of DoubleBufferPanel))
         Dim ListGrupy As New List(Of List(Of DoubleBufferPanel))
 
-        For i = 0 To listagracza.Count - 1 Step 1
+        For i = 0 To listagracza.Count - 1
             Dim temp As Boolean = True
-            For k = 0 To ListGrupy.Count - 1 Step 1
+            For k = 0 To ListGrupy.Count - 1
                 If ListGrupy(k).Contains(listagracza(i)) Then
                     temp = False
                     Exit For
@@ -589,8 +589,8 @@ Public Class Form2
                 listagrupy.Add(listagracza(i))
                 Dim x As Integer = 0
                 Dim y As Integer = 0
-                For j = 0 To listaLokalizacji.Count - 1 Step 1
-                    For k = 0 To listaLokalizacji(j).Count - 1 Step 1
+                For j = 0 To listaLokalizacji.Count - 1
+                    For k = 0 To listaLokalizacji(j).Count - 1
                         If listaLokalizacji(j)(k).Name = listagracza(i).Name Then
                             x = j
                             y = k
@@ -620,10 +620,10 @@ Public Class Form2
         'Grupy utworzone nowe
         'Łączenie tych samych w grupy
 
-        For i = 0 To ListGrupy.Count - 1 Step 1
-            For j = 0 To ListGrupy(i).Count - 1 Step 1
+        For i = 0 To ListGrupy.Count - 1
+            For j = 0 To ListGrupy(i).Count - 1
                 Dim pane As DoubleBufferPanel = ListGrupy(i)(j)
-                For k = 0 To ListGrupy.Count - 1 Step 1
+                For k = 0 To ListGrupy.Count - 1
                     If k <> i And ListGrupy(k).Contains(pane) Then
                         ' The merged-from group is cleared rather than removed, so the indices i
                         ' and k stay valid. Empty groups are dropped afterwards.
@@ -670,10 +670,10 @@ Public Class Form2
             freedPoi.Add(listWolnoscAktualnego)
         Next
         'prawa krawedz
-        For x = 0 To b - 1 Step 1
+        For x = 0 To b - 1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
             ' prawa krawedz do gory
-            For y = 0 To a - 1 Step 1
+            For y = 0 To a - 1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
                 Else
@@ -703,10 +703,10 @@ Public Class Form2
         Next
 
         'do dolu     
-        For y = 0 To a - 1 Step 1
+        For y = 0 To a - 1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
             ' prawa krawedz do gory
-            For x = 0 To b - 1 Step 1
+            For x = 0 To b - 1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
                 Else
@@ -727,11 +727,11 @@ Public Class Form2
     ''' </summary>
     Private Function brzegi(ByRef listagracza As List(Of DoubleBufferPanel)) As List(Of DoubleBufferPanel)
         Dim Listabrzegi As New List(Of DoubleBufferPanel)
-        For i = 0 To listagracza.Count - 1 Step 1
+        For i = 0 To listagracza.Count - 1
             Dim x As Integer = 0
             Dim y As Integer = 0
-            For j = 0 To listaLokalizacji.Count - 1 Step 1
-                For k = 0 To listaLokalizacji(j).Count - 1 Step 1
+            For j = 0 To listaLokalizacji.Count - 1
+                For k = 0 To listaLokalizacji(j).Count - 1
                     If listaLokalizacji(j)(k).Name = listagracza(i).Name Then
                         x = j
                         y = k
@@ -761,7 +761,7 @@ Public Class Form2
     Private Sub Panel_glowny_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel_glowny.Paint
 
         Dim Gr As Graphics = e.Graphics
-        For i = 0 To listaLiniwszystkich.Count - 1 Step 1
+        For i = 0 To listaLiniwszystkich.Count - 1
             listaLiniwszystkich(i).Item1.Visible = False
             listaLiniwszystkich(i).Item2.Visible = False
             Panel_glowny.Update()
