@@ -24,10 +24,7 @@ Public Class Form2
             progressba.Value += val
         End If
     End Sub
-    ''' <summary>
-    ''' Named Form1_Load but bound to this form's Load event through Handles MyBase.Load.
-    ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Panel1.Location = New Point((Me.Width - Panel1.Width) / 2, (Me.Height - Panel1.Height) / 2)
         ' One step per board panel plus one. With the defaults 15 and 20 that is 19 * 24 = 456
         ' panels, so Maximum is 457.

@@ -341,7 +341,7 @@ Public Class GraSieciowa
             End With
         End If
     End Sub
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub GraSieciowa_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         startserver()
         Panel1.Location = New Point((Me.Width - Panel1.Width) / 2, ((Me.Height - Panel1.Height) / 2))
         ProgressBar1.Maximum = (wysokosc + 4) * (szerokosc + 4) + 1
