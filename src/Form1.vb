@@ -102,23 +102,23 @@ Public Class Form1
                 End With
                 g.Dispose()
                 addProgress(1, ProgressBar1)
-                setLabelTxt(nowyPanel_z_gora_lewo, Panel_glowny)
+                dodajPole(nowyPanel_z_gora_lewo, Panel_glowny)
                 listachwilowa.Add(nowyPanel_z_gora_lewo)
             Next
             listaLokalizacji.Add(listachwilowa)
         Next
 
     End Sub
-    Private Delegate Sub setLabelTxtInvoker(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
+    Private Delegate Sub dodajPoleInvoker(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
     ''' <summary>
     ''' Same marshalling for adding each new cell to Panel_glowny; the worker waits for every add.
     ''' </summary>
-    Private Sub setLabelTxt(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
+    Private Sub dodajPole(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
 
-        If lbl.InvokeRequired Then
-            lbl.Invoke(New setLabelTxtInvoker(AddressOf setLabelTxt), New Object() {(text), lbl})
+        If plansza.InvokeRequired Then
+            plansza.Invoke(New dodajPoleInvoker(AddressOf dodajPole), New Object() {(pole), plansza})
         Else
-            lbl.Controls.Add(text)
+            plansza.Controls.Add(pole)
 
 
         End If

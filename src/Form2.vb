@@ -14,7 +14,7 @@ Public Class Form2
     Dim listazlapaneGracz2 As New List(Of DoubleBufferPanel)
     Dim listaLiniwszystkich As New List(Of Tuple(Of DoubleBufferPanel, DoubleBufferPanel, Color))
     Private Delegate Sub addProgressInvoker(ByVal val As Integer, ByVal progressba As ProgressBar)
-    Private Delegate Sub setLabelTxtInvoker(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
+    Private Delegate Sub dodajPoleInvoker(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
     Private Sub addProgress(ByVal val As Integer, ByVal progressba As ProgressBar)
         If progressba.InvokeRequired Then
             ' Invoke blocks the worker until the UI thread has run the update, so progress steps
@@ -51,7 +51,7 @@ Public Class Form2
     End Sub
 
     ''' <summary>
-    ''' Runs on a worker thread. Every control access goes through addProgress and setLabelTxt,
+    ''' Runs on a worker thread. Every control access goes through addProgress and dodajPole,
     ''' which marshal to the UI thread.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
@@ -91,7 +91,7 @@ Public Class Form2
                 Gr.Dispose()
 
                 addProgress(1, ProgressBar1)
-                setLabelTxt(pan, Panel_glowny)
+                dodajPole(pan, Panel_glowny)
                 listapanele.Add(pan)
 
             Next
@@ -102,12 +102,12 @@ Public Class Form2
 
 
     End Sub
-    Private Sub setLabelTxt(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
-        If lbl.InvokeRequired Then
+    Private Sub dodajPole(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
+        If plansza.InvokeRequired Then
             ' Child panels are added on the UI thread that owns Panel_glowny.
-            lbl.Invoke(New setLabelTxtInvoker(AddressOf setLabelTxt), text, lbl)
+            plansza.Invoke(New dodajPoleInvoker(AddressOf dodajPole), pole, plansza)
         Else
-            lbl.Controls.Add(text)
+            plansza.Controls.Add(pole)
         End If
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted

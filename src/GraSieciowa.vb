@@ -397,20 +397,20 @@ Public Class GraSieciowa
                 End With
                 g.Dispose()
                 addProgress(1, ProgressBar1)
-                setLabelTxt(pan, Panel_glowny)
+                dodajPole(pan, Panel_glowny)
                 kolumna.Add(pan)
             Next
             listaLokalizacji.Add(kolumna)
         Next
     End Sub
 
-    Private Delegate Sub setLabelTxtInvoker(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
+    Private Delegate Sub dodajPoleInvoker(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
 
-    Private Sub setLabelTxt(ByVal text As DoubleBufferPanel, ByVal lbl As DoubleBufferPanel)
-        If lbl.InvokeRequired Then
-            lbl.Invoke(New setLabelTxtInvoker(AddressOf setLabelTxt), text, lbl)
+    Private Sub dodajPole(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
+        If plansza.InvokeRequired Then
+            plansza.Invoke(New dodajPoleInvoker(AddressOf dodajPole), pole, plansza)
         Else
-            lbl.Controls.Add(text)
+            plansza.Controls.Add(pole)
         End If
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
