@@ -8,11 +8,10 @@ Public Class Form1
     ''' </summary>
     Dim gracz As Boolean = True
     ''' <summary>
-    ''' The initialiser reads the field's own default value, so the colour starts as Color.Empty and
-    ''' must be assigned before the form loads.
+    ''' The colour starts as Color.Empty and must be assigned before the form loads.
     ''' </summary>
-    Public kolorgracza1 As Color = kolorgracza1
-    Public kolorgracza2 As Color = kolorgracza2
+    Public kolorgracza1 As Color
+    Public kolorgracza2 As Color
     Dim listaKropekGracz1 As New List(Of DoubleBufferPanel)
     Dim listaKropekGracz2 As New List(Of DoubleBufferPanel)
     Dim bit As Bitmap
@@ -30,7 +29,7 @@ Public Class Form1
     ''' </summary>
     Private Sub addProgress(ByVal val As Integer, ByVal progressba As ProgressBar)
         If progressba.InvokeRequired Then
-            progressba.Invoke(New addProgressInvoker(AddressOf addProgress), New Object() {(val), progressba})
+            progressba.Invoke(New addProgressInvoker(AddressOf addProgress), val, progressba)
         Else
             progressba.Value += val
         End If
@@ -116,7 +115,7 @@ Public Class Form1
     Private Sub dodajPole(ByVal pole As DoubleBufferPanel, ByVal plansza As DoubleBufferPanel)
 
         If plansza.InvokeRequired Then
-            plansza.Invoke(New dodajPoleInvoker(AddressOf dodajPole), New Object() {(pole), plansza})
+            plansza.Invoke(New dodajPoleInvoker(AddressOf dodajPole), pole, plansza)
         Else
             plansza.Controls.Add(pole)
 
