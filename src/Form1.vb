@@ -599,13 +599,13 @@ Public Class Form1
     ''' </summary>
     Private Function freedomPoints(ByRef Sasiadujace As List(Of DoubleBufferPanel)) As List(Of List(Of DoubleBufferPanel))
         Dim strefy As New List(Of List(Of DoubleBufferPanel))
-        ' z counts rows per column (wysokosc + 4) and z2 counts columns (szerokosc + 4); with the
-        ' defaults these are 19 and 24.
-        Dim z As Integer = listaLokalizacji(0).Count
-        Dim z2 As Integer = listaLokalizacji.Count
-        For h = z2 - 1 To 0 Step -1
+        ' liczbaWierszy counts rows per column (wysokosc + 4) and liczbaKolumn counts columns
+        ' (szerokosc + 4); with the defaults these are 19 and 24.
+        Dim liczbaWierszy As Integer = listaLokalizacji(0).Count
+        Dim liczbaKolumn As Integer = listaLokalizacji.Count
+        For h = liczbaKolumn - 1 To 0 Step -1
             Dim lt As New List(Of DoubleBufferPanel)
-            For gt = z - 1 To 0 Step -1
+            For gt = liczbaWierszy - 1 To 0 Step -1
                 If Sasiadujace.Contains(listaLokalizacji(h)(gt)) = False Then
                     lt.Add(listaLokalizacji(h)(gt))
                 Else
@@ -615,9 +615,9 @@ Public Class Form1
             strefy.Add(lt)
         Next
 
-        For h = 0 To z2 - 1
+        For h = 0 To liczbaKolumn - 1
             Dim lt As New List(Of DoubleBufferPanel)
-            For gt = 0 To z - 1
+            For gt = 0 To liczbaWierszy - 1
                 If Sasiadujace.Contains(listaLokalizacji(h)(gt)) = False Then
                     lt.Add(listaLokalizacji(h)(gt))
                 Else
@@ -627,9 +627,9 @@ Public Class Form1
             strefy.Add(lt)
         Next
 
-        For w = z - 1 To 0 Step -1
+        For w = liczbaWierszy - 1 To 0 Step -1
             Dim lt As New List(Of DoubleBufferPanel)
-            For gt = z2 - 1 To 0 Step -1
+            For gt = liczbaKolumn - 1 To 0 Step -1
                 If Sasiadujace.Contains(listaLokalizacji(gt)(w)) = False Then
                     lt.Add(listaLokalizacji(gt)(w))
                 Else
@@ -637,13 +637,13 @@ Public Class Form1
                 End If
             Next
             strefy.Add(lt)
-            If w = z2 Then
+            If w = liczbaKolumn Then
                 Exit For
             End If
         Next
-        For w = 0 To z - 1
+        For w = 0 To liczbaWierszy - 1
             Dim lt As New List(Of DoubleBufferPanel)
-            For gt = 0 To z2 - 1
+            For gt = 0 To liczbaKolumn - 1
                 If Sasiadujace.Contains(listaLokalizacji(gt)(w)) = False Then
                     lt.Add(listaLokalizacji(gt)(w))
                 Else
@@ -651,7 +651,7 @@ Public Class Form1
                 End If
             Next
             strefy.Add(lt)
-            If w = z2 Then
+            If w = liczbaKolumn Then
                 Exit For
             End If
         Next

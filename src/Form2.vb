@@ -643,20 +643,20 @@ Public Class Form2
     End Function
 
     ''' <summary>
-    ''' Returns 2 * b + 2 * a rays, one from each end of every column and row. With the defaults
-    ''' that is 2 * 24 + 2 * 19 = 86 lists, some possibly empty.
+    ''' Returns 2 * liczbaKolumn + 2 * liczbaWierszy rays, one from each end of every column and
+    ''' row. With the defaults that is 2 * 24 + 2 * 19 = 86 lists, some possibly empty.
     ''' </summary>
     Private Function freedomPoints(ByRef Sasiadujace As List(Of DoubleBufferPanel)) As List(Of List(Of DoubleBufferPanel))
         Dim freedPoi As New List(Of List(Of DoubleBufferPanel))
         'lewa krawedz
-        Dim a As Integer = listaLokalizacji(0).Count
-        Dim b As Integer = listaLokalizacji.Count
+        Dim liczbaWierszy As Integer = listaLokalizacji(0).Count
+        Dim liczbaKolumn As Integer = listaLokalizacji.Count
 
 
-        For x = b - 1 To 0 Step -1
+        For x = liczbaKolumn - 1 To 0 Step -1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
             ' lewa krawedz do gory
-            For y = a - 1 To 0 Step -1
+            For y = liczbaWierszy - 1 To 0 Step -1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
 
@@ -667,10 +667,10 @@ Public Class Form2
             freedPoi.Add(listWolnoscAktualnego)
         Next
         'prawa krawedz
-        For x = 0 To b - 1
+        For x = 0 To liczbaKolumn - 1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
             ' prawa krawedz do gory
-            For y = 0 To a - 1
+            For y = 0 To liczbaWierszy - 1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
                 Else
@@ -682,11 +682,11 @@ Public Class Form2
 
         'Gora 
         'prawa krawedz
-        For y = a - 1 To 0 Step -1
+        For y = liczbaWierszy - 1 To 0 Step -1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
 
             'prawa krawedz do gory
-            For x = b - 1 To 0 Step -1
+            For x = liczbaKolumn - 1 To 0 Step -1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
                 Else
@@ -694,16 +694,16 @@ Public Class Form2
                 End If
             Next
             freedPoi.Add(listWolnoscAktualnego)
-            If y = b Then
+            If y = liczbaKolumn Then
                 Exit For
             End If
         Next
 
         'do dolu     
-        For y = 0 To a - 1
+        For y = 0 To liczbaWierszy - 1
             Dim listWolnoscAktualnego As New List(Of DoubleBufferPanel)
             ' prawa krawedz do gory
-            For x = 0 To b - 1
+            For x = 0 To liczbaKolumn - 1
                 If Not Sasiadujace.Contains(listaLokalizacji(x)(y)) Then
                     listWolnoscAktualnego.Add(listaLokalizacji(x)(y))
                 Else
@@ -711,7 +711,7 @@ Public Class Form2
                 End If
             Next
             freedPoi.Add(listWolnoscAktualnego)
-            If y = b Then
+            If y = liczbaKolumn Then
                 Exit For
             End If
         Next

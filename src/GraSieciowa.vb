@@ -943,11 +943,11 @@ Public Class GraSieciowa
     End Function
     Private Function freedomPoints(ByRef Sasiadujace As List(Of DoubleBufferPanel)) As List(Of List(Of DoubleBufferPanel))
         Dim grupy As List(Of List(Of DoubleBufferPanel)) = New List(Of List(Of DoubleBufferPanel))
-        Dim width As Integer = listaLokalizacji(0).Count
-        Dim Height As Integer = listaLokalizacji.Count
-        For a = Height - 1 To 0 Step -1
+        Dim liczbaWierszy As Integer = listaLokalizacji(0).Count
+        Dim liczbaKolumn As Integer = listaLokalizacji.Count
+        For a = liczbaKolumn - 1 To 0 Step -1
             Dim kolumna As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
-            For b = width - 1 To 0 Step -1
+            For b = liczbaWierszy - 1 To 0 Step -1
 
                 If Sasiadujace.Contains(listaLokalizacji(a)(b)) = False Then
                     kolumna.Add(listaLokalizacji(a)(b))
@@ -957,9 +957,9 @@ Public Class GraSieciowa
             Next
             grupy.Add(kolumna)
         Next
-        For a = 0 To Height - 1
+        For a = 0 To liczbaKolumn - 1
             Dim kolumna As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
-            For b = 0 To width - 1
+            For b = 0 To liczbaWierszy - 1
                 If Sasiadujace.Contains(listaLokalizacji(a)(b)) = False Then
                     kolumna.Add(listaLokalizacji(a)(b))
                 Else
@@ -968,9 +968,9 @@ Public Class GraSieciowa
             Next
             grupy.Add(kolumna)
         Next
-        For a = width - 1 To 0 Step -1
+        For a = liczbaWierszy - 1 To 0 Step -1
             Dim kolumna As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
-            For b = Height - 1 To 0 Step -1
+            For b = liczbaKolumn - 1 To 0 Step -1
 
                 If Sasiadujace.Contains(listaLokalizacji(b)(a)) = False Then
                     kolumna.Add(listaLokalizacji(b)(a))
@@ -979,14 +979,14 @@ Public Class GraSieciowa
                 End If
             Next
             grupy.Add(kolumna)
-            If a = Height Then
+            If a = liczbaKolumn Then
                 Exit For
             End If
         Next
 
-        For a = 0 To width - 1
+        For a = 0 To liczbaWierszy - 1
             Dim kolumna As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
-            For b = 0 To Height - 1
+            For b = 0 To liczbaKolumn - 1
                 If Sasiadujace.Contains(listaLokalizacji(b)(a)) = False Then
                     kolumna.Add(listaLokalizacji(b)(a))
                 Else
@@ -994,7 +994,7 @@ Public Class GraSieciowa
                 End If
             Next
             grupy.Add(kolumna)
-            If a = Height Then
+            If a = liczbaKolumn Then
                 Exit For
             End If
         Next
