@@ -91,58 +91,52 @@ Public Class GraSieciowa
         gListening = False
     End Sub
 
-    Private Sub ReceiveBackground(ByVal test As Socket)
-        With test
-            Dim receiveSocket As Socket = test
-            Dim st_ReceiveTimeout_Milliseconds As Integer = 500
-            receiveSocket.ReceiveTimeout = st_ReceiveTimeout_Milliseconds
-            Dim receiveBuffer_bufferSize As Integer = 1024
-            Dim receiveBuffer As Byte() = New Byte(receiveBuffer_bufferSize - 1) {}
-            Dim nBytesReceived As Integer = 0
+    Private Sub ReceiveBackground(ByVal receiveSocket As Socket)
+        Dim st_ReceiveTimeout_Milliseconds As Integer = 500
+        receiveSocket.ReceiveTimeout = st_ReceiveTimeout_Milliseconds
+        Dim receiveBuffer_bufferSize As Integer = 1024
+        Dim receiveBuffer As Byte() = New Byte(receiveBuffer_bufferSize - 1) {}
+        Dim nBytesReceived As Integer = 0
 
-            Try
-                nBytesReceived = receiveSocket.Receive(receiveBuffer, 0, receiveBuffer_bufferSize, SocketFlags.None)
+        Try
+            nBytesReceived = receiveSocket.Receive(receiveBuffer, 0, receiveBuffer_bufferSize, SocketFlags.None)
 
-            Catch ex As Exception
-                ' An exception is thrown if the time taken to receive is more than ReceiveTimeOut.
-                ' This includes timeout for cases where no data was ever available to be received.                
-                If receiveSocket.Connected Then
-                    'only do this when we're connected
-                    receiveSocket.Close()
-                End If
-                Return
-            End Try
-
-            If nBytesReceived < 1 OrElse receiveSocket.Connected = False Then
-                'the other end closed the socket if Receive returns 0.                
-                If receiveSocket.Connected Then
-                    receiveSocket.Close()
-                End If
-                Return
+        Catch ex As Exception
+            ' An exception is thrown if the time taken to receive is more than ReceiveTimeOut.
+            ' This includes timeout for cases where no data was ever available to be received.                
+            If receiveSocket.Connected Then
+                'only do this when we're connected
+                receiveSocket.Close()
             End If
+            Return
+        End Try
 
-            Dim entireBufferExactSize As Byte() = New Byte(nBytesReceived - 1) {}
-            Array.Copy(receiveBuffer, entireBufferExactSize, nBytesReceived)
+        If nBytesReceived < 1 OrElse receiveSocket.Connected = False Then
+            'the other end closed the socket if Receive returns 0.                
+            If receiveSocket.Connected Then
+                receiveSocket.Close()
+            End If
+            Return
+        End If
 
-            Dim aFinishedData As SentOrReceivedData = Nothing
-            aFinishedData.ActualBytes = entireBufferExactSize
-            Dim pArg As Byte() = entireBufferExactSize
-            ReportDoneReceiving_CrossThread(aFinishedData)
+        Dim entireBufferExactSize As Byte() = New Byte(nBytesReceived - 1) {}
+        Array.Copy(receiveBuffer, entireBufferExactSize, nBytesReceived)
 
-            Try
-                receiveSocket.Send(pArg)
-                aFinishedData = Nothing
-                aFinishedData.ActualBytes = pArg
-            Catch ex As Exception
-                ' An exception is thrown if the time taken to send is more than SendTimeOut.
-                If receiveSocket.Connected Then
-                    'only do this when we're connected
-                    receiveSocket.Close()
-                End If
-                Return
-            End Try
+        Dim aFinishedData As SentOrReceivedData = Nothing
+        aFinishedData.ActualBytes = entireBufferExactSize
+        ReportDoneReceiving_CrossThread(aFinishedData)
 
-        End With
+        Try
+            receiveSocket.Send(entireBufferExactSize)
+        Catch ex As Exception
+            ' An exception is thrown if the time taken to send is more than SendTimeOut.
+            If receiveSocket.Connected Then
+                'only do this when we're connected
+                receiveSocket.Close()
+            End If
+            Return
+        End Try
+
     End Sub
 
     Private Sub StopListening()
@@ -169,13 +163,12 @@ Public Class GraSieciowa
         Me.ReportDoneReceiving(pArg)
     End Sub
     Private Sub ReportDoneReceiving(ByVal pArg As Object)
-        Dim tmp As Object = pArg
         Dim recData As SentOrReceivedData
 
         If pArg Is Nothing Then
             recData = New SentOrReceivedData
         Else
-            recData = DirectCast(tmp, SentOrReceivedData)
+            recData = DirectCast(pArg, SentOrReceivedData)
         End If
 
         Dim debugBytes As Byte() = recData.ActualBytes
@@ -312,7 +305,6 @@ Public Class GraSieciowa
         Dim targetNode As New System.Net.IPEndPoint(target, gport)
         Dim sendTimeout_Milliseconds As Integer = 500
 
-        Dim bytesPerPacket_Max = 1024
         Using aSocket As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
             Try
                 aSocket.Connect(targetNode)
@@ -438,13 +430,11 @@ Public Class GraSieciowa
             Return Nothing
         End If
 
-        Dim ip As String = pIp
-        Dim iptemp As IPAddress = Nothing
-        If Not IPAddress.TryParse(ip, iptemp) Then
+        Dim targetIp As IPAddress = Nothing
+        If Not IPAddress.TryParse(pIp, targetIp) Then
             Return Nothing
         End If
 
-        Dim targetIp As System.Net.IPAddress = System.Net.IPAddress.Parse(pIp)
         Dim targetNode As New System.Net.IPEndPoint(targetIp, pPort)
         Dim sendTimeout_Milliseconds As Integer = 500
 
