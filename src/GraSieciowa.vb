@@ -20,8 +20,8 @@ Public Class GraSieciowa
     Private publicznyjedensocked As Socket
     Private Delegate Sub ReportDoneReceiving_Delegate(ByVal pArg As Object)
     Private gSocket As Socket = Nothing
-    Private ascii As Encoding = Encoding.Default
-    Private unicode As Encoding = Encoding.Default
+    Private kodowanieOdbioru As Encoding = Encoding.Default
+    Private kodowanieWysylania As Encoding = Encoding.Default
     Public wysokosc As Integer = 15
     Public szerokosc As Integer = 20
     Private listaLokalizacji As List(Of List(Of DoubleBufferPanel)) = New List(Of List(Of DoubleBufferPanel))
@@ -35,7 +35,7 @@ Public Class GraSieciowa
     Private listazlapaneGracz1 As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
     Private listazlapaneGracz2 As List(Of DoubleBufferPanel) = New List(Of DoubleBufferPanel)
     Private listaLiniwszystkich As List(Of Tuple(Of DoubleBufferPanel, DoubleBufferPanel, Color)) = New List(Of Tuple(Of DoubleBufferPanel, DoubleBufferPanel, Color))
-    Private test As Integer = 0
+    Private nieudanePolaczenia As Integer = 0
     Dim ran As New Random()
     Public czerwony As New SolidBrush(kolorGracz2), zielony As New SolidBrush(kolorGracz1)
     Private Sub startserver()
@@ -171,10 +171,10 @@ Public Class GraSieciowa
             recData = DirectCast(pArg, SentOrReceivedData)
         End If
 
-        Dim debugBytes As Byte() = recData.ActualBytes
-        Dim debugChars(ascii.GetCharCount(debugBytes, 0, debugBytes.Length) - 1) As Char
-        ascii.GetChars(debugBytes, 0, debugBytes.Length, debugChars, 0)
-        Dim receivedString As New String(debugChars)
+        Dim receivedBytes As Byte() = recData.ActualBytes
+        Dim receivedChars(kodowanieOdbioru.GetCharCount(receivedBytes, 0, receivedBytes.Length) - 1) As Char
+        kodowanieOdbioru.GetChars(receivedBytes, 0, receivedBytes.Length, receivedChars, 0)
+        Dim receivedString As New String(receivedChars)
         If receivedString = "%1" Then
             ' Nic nie rob i nie wypisuj
         ElseIf receivedString.Contains("7564#") Then
@@ -319,7 +319,7 @@ Public Class GraSieciowa
 
             'Einai syndedemeno, mporei na stelnei.
             aSocket.SendTimeout = sendTimeout_Milliseconds
-            aSocket.Send(unicode.GetBytes(msg))
+            aSocket.Send(kodowanieWysylania.GetBytes(msg))
             aSocket.ReceiveTimeout = sendTimeout_Milliseconds
         End Using
     End Sub
@@ -411,10 +411,10 @@ Public Class GraSieciowa
         Panel4.Visible = False
         If serwerczynie = False Then
             Dim odpowiedz As Byte()
-            odpowiedz = ConnectSendReceive(unicode.GetBytes("9991#"), adresIpKlienta, gport)
+            odpowiedz = ConnectSendReceive(kodowanieWysylania.GetBytes("9991#"), adresIpKlienta, gport)
 
             Do While odpowiedz Is Nothing OrElse odpowiedz.Length <= 0
-                odpowiedz = ConnectSendReceive(unicode.GetBytes("9991#"), adresIpKlienta, gport)
+                odpowiedz = ConnectSendReceive(kodowanieWysylania.GetBytes("9991#"), adresIpKlienta, gport)
             Loop
         End If
         If granaczas = True Then
@@ -1054,16 +1054,16 @@ Public Class GraSieciowa
 
         Dim odpowiedz As Byte() = ConnectSendReceive(Encoding.UTF8.GetBytes("%1"), adresIpKlienta, gport)
         If odpowiedz Is Nothing Then
-            If test = 0 Then
+            If nieudanePolaczenia = 0 Then
 
                 Panel5.BackgroundImage = My.Resources.ledCornerOrange
-                test += 1
+                nieudanePolaczenia += 1
             Else
 
                 Panel5.BackgroundImage = My.Resources.ledCornerRed
             End If
         Else
-            test = 0
+            nieudanePolaczenia = 0
             Panel5.BackgroundImage = My.Resources.ledCornerGreen
         End If
     End Sub
