@@ -232,11 +232,9 @@ Public Class Form1
 
         End If
 
-        Dim listaSTREFOWA As New List(Of List(Of DoubleBufferPanel))
-        listaSTREFOWA = freedomPoints(listabrzegowa)
+        Dim listaSTREFOWA As List(Of List(Of DoubleBufferPanel)) = freedomPoints(listabrzegowa)
         If gracz Then
-            Dim listagrupwrogowych As New List(Of List(Of DoubleBufferPanel))
-            listagrupwrogowych = grupuj(listaKropekGracz2)
+            Dim listagrupwrogowych As List(Of List(Of DoubleBufferPanel)) = grupuj(listaKropekGracz2)
             listagrupwrogowych = Edycjagrup(listaKropekGracz1, listagrupwrogowych, listabrzegowa, listaSTREFOWA)
 
             For ty = 0 To listagrupwrogowych.Count - 1
@@ -270,8 +268,7 @@ Public Class Form1
 
             kONIECGRY()
         Else
-            Dim listagrupwrogowych As New List(Of List(Of DoubleBufferPanel))
-            listagrupwrogowych = grupuj(listaKropekGracz1)
+            Dim listagrupwrogowych As List(Of List(Of DoubleBufferPanel)) = grupuj(listaKropekGracz1)
             listagrupwrogowych = Edycjagrup(listaKropekGracz2, listagrupwrogowych, listabrzegowa, listaSTREFOWA)
             For ty = 0 To listagrupwrogowych.Count - 1
                 rysujLinie(listagrupwrogowych(ty), listaKropekGracz2, listazlapaneGracz2)

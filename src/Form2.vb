@@ -200,12 +200,11 @@ Public Class Form2
             SasiadujaceGracz1.AddRange(brzegi(listaKropekGracz2))
         End If
 
-        Dim pointy_wolnosci As New List(Of List(Of DoubleBufferPanel))
         ' Rays run inward from all four board edges along every row and column. Each ray collects
         ' cells until it meets a cell next to some dot.
-        pointy_wolnosci = freedomPoints(SasiadujaceGracz1)
+        Dim pointy_wolnosci As List(Of List(Of DoubleBufferPanel)) = freedomPoints(SasiadujaceGracz1)
 
-        Dim grupy As New List(Of List(Of DoubleBufferPanel))
+        Dim grupy As List(Of List(Of DoubleBufferPanel))
         'grupy
 
         If gracz Then

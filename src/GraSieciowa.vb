@@ -604,9 +604,8 @@ Public Class GraSieciowa
         If (listaKropekGracz2.Count <> 0) Then
             listaBrzegowa.AddRange(brzegi(listaKropekGracz2))
         End If
-        Dim Listastrefowa As List(Of List(Of DoubleBufferPanel)) = New List(Of List(Of DoubleBufferPanel))
-        Listastrefowa = freedomPoints(listaBrzegowa)
-        Dim grupy As List(Of List(Of DoubleBufferPanel)) = New List(Of List(Of DoubleBufferPanel))
+        Dim Listastrefowa As List(Of List(Of DoubleBufferPanel)) = freedomPoints(listaBrzegowa)
+        Dim grupy As List(Of List(Of DoubleBufferPanel))
         If gracz = True Then
             grupy = grupuj(listaKropekGracz2)
             grupy = Edycjagrup(listaKropekGracz1, grupy, listaBrzegowa, Listastrefowa)

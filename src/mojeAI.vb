@@ -45,11 +45,9 @@ Public Class mojeAI
 
             Dim kandydaciHard As New List(Of DoubleBufferPanel)
             Dim kandydaciMeduim As New List(Of DoubleBufferPanel)
-            Dim listagrup As New List(Of List(Of DoubleBufferPanel))
-            listagrup = grupuj(listaKropekGracz1)
+            Dim listagrup As List(Of List(Of DoubleBufferPanel)) = grupuj(listaKropekGracz1)
 
-            Dim ListaKoloZielonego As New List(Of DoubleBufferPanel)
-            ListaKoloZielonego = koloZielonegoListaPrawolewo(listaKropekGracz2)
+            Dim ListaKoloZielonego As List(Of DoubleBufferPanel) = koloZielonegoListaPrawolewo(listaKropekGracz2)
 
             Dim ListaSpecjalne As New List(Of DoubleBufferPanel)
             Dim ListaZwykle As New List(Of DoubleBufferPanel)
@@ -58,8 +56,7 @@ Public Class mojeAI
             ' orthogonally go to ListaSpecjalne (medium); the rest go to ListaZwykle (hard). Both
             ' lists collect cells across all groups.
             For x = 0 To listagrup.Count - 1
-                Dim okrazbmp2 As New List(Of DoubleBufferPanel)
-                okrazbmp2 = koloZielonegoListaPrawolewo(listagrup(x))
+                Dim okrazbmp2 As List(Of DoubleBufferPanel) = koloZielonegoListaPrawolewo(listagrup(x))
                 WspulneIWolne(okrazbmp2, ListaKoloZielonego, ListaSpecjalne, ListaZwykle)
             Next
 
@@ -67,16 +64,14 @@ Public Class mojeAI
             kandydaciMeduim.AddRange(ListaSpecjalne)
 
             'skosy
-            Dim listaskosy As New List(Of DoubleBufferPanel)
-            listaskosy = koloZielonegoSkosy(listaKropekGracz2)
+            Dim listaskosy As List(Of DoubleBufferPanel) = koloZielonegoSkosy(listaKropekGracz2)
             Dim grupowanie As New List(Of DoubleBufferPanel)
             Dim wspolne As New List(Of DoubleBufferPanel)
             Dim wyjatkowe As New List(Of DoubleBufferPanel)
             ' Builds the union of free orthogonal neighbours of all opponent groups, without
             ' repeats, and splits it by whether each cell is also diagonal to an own dot.
             For x = 0 To listagrup.Count - 1
-                Dim listabmp3 As New List(Of DoubleBufferPanel)
-                listabmp3 = koloZielonegoListaPrawolewo(listagrup(x))
+                Dim listabmp3 As List(Of DoubleBufferPanel) = koloZielonegoListaPrawolewo(listagrup(x))
                 For y = 0 To listabmp3.Count - 1
                     If Not grupowanie.Contains(listabmp3(y)) Then grupowanie.Add(listabmp3(y))
                 Next
@@ -86,10 +81,9 @@ Public Class mojeAI
 
             kandydaciMeduim.AddRange(wspolne)
 
-            Dim ListaMozliwecalegoKoloZielonego As New List(Of DoubleBufferPanel)
             ' Takes a second ring: free orthogonal neighbours of the cells that are not diagonal
             ' to an own dot. Those that are diagonal to an own dot join the medium candidates too.
-            ListaMozliwecalegoKoloZielonego = koloZielonegoListaPrawolewo(wyjatkowe)
+            Dim ListaMozliwecalegoKoloZielonego As List(Of DoubleBufferPanel) = koloZielonegoListaPrawolewo(wyjatkowe)
 
             Dim WSPOLNE3, wyjatkowe4 As New List(Of DoubleBufferPanel)
             WspulneIWolne(ListaMozliwecalegoKoloZielonego, listaskosy, WSPOLNE3, wyjatkowe4)
@@ -101,19 +95,16 @@ Public Class mojeAI
             usuwanieNieoplacalnychDopolozenia(kandydaciHard)
             usuwanieNieoplacalnychDopolozenia(kandydaciMeduim)
 
-            Dim OKRAZ As New List(Of DoubleBufferPanel)
             ' This set is built around the computer's own dots, not the opponent's.
-            OKRAZ = okrazonelewoprawo(listaKropekGracz2)
-            Dim potencjalneokrazenie As New List(Of DoubleBufferPanel)
+            Dim OKRAZ As List(Of DoubleBufferPanel) = okrazonelewoprawo(listaKropekGracz2)
             ' Cells that are the single free orthogonal side of some opponent group.
-            potencjalneokrazenie = PotencjalneOkrazenieSlabe(listagrup)
+            Dim potencjalneokrazenie As List(Of DoubleBufferPanel) = PotencjalneOkrazenieSlabe(listagrup)
 
             If potencjalneokrazenie.Count > 0 Then ' jezeli jest zadne okrazenie i sa jakies potencjalne to rozpatruje to
 
-                Dim ListaMozliwych As New List(Of DoubleBufferPanel)
                 Dim MozliwychBezPrzerw As New List(Of DoubleBufferPanel) ' chcialem zeby to robil ale algorytm wtedy sie nie miesci w 10 sek. a uzywanie infinuum odpada
 
-                ListaMozliwych = SprawdzCzyJestPotencjalneOkrazenie(potencjalneokrazenie, listagrup)
+                Dim ListaMozliwych As List(Of DoubleBufferPanel) = SprawdzCzyJestPotencjalneOkrazenie(potencjalneokrazenie, listagrup)
 
 
                 ' Candidates that pass for a whole group are taken first. If none passes, a
