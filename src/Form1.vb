@@ -96,7 +96,6 @@ Public Class Form1
                     ' defaults the list is 24 columns by 19 rows.
                     If szer = -2 Or szer = -1 Or wys = -1 Or wys = -2 Or szer = szerokosc Or wys = wysokosc Or szer = szerokosc + 1 Or wys = wysokosc + 1 Then
                         .Enabled = False
-                    Else
                     End If
                 End With
                 g.Dispose()
@@ -183,7 +182,6 @@ Public Class Form1
             For x As Integer = 0 To listaLokalizacji(j).Count - 1
                 If listaLokalizacji(j)(x).Enabled = True Then
                     ilewolnych += 1
-                Else
                 End If
             Next
         Next
@@ -248,8 +246,7 @@ Public Class Form1
                     If listazlapaneGracz1.Contains(listagrupwrogowych(ty)(gr)) = False Then
                         listazlapaneGracz1.Add(listagrupwrogowych(ty)(gr))
                         listagrupwrogowych(ty)(gr).Enabled = False
-                        If listaKropekGracz2.IndexOf(listagrupwrogowych(ty)(gr)) = -1 Then
-                        Else
+                        If listaKropekGracz2.IndexOf(listagrupwrogowych(ty)(gr)) <> -1 Then
                             listaKropekGracz2.RemoveAt(listaKropekGracz2.IndexOf(listagrupwrogowych(ty)(gr)))
                             listaKropekGracz1.Add(listagrupwrogowych(ty)(gr))
                         End If
@@ -259,8 +256,7 @@ Public Class Form1
             Next
             ' The turn passes only when nothing was captured, so a capture gives the mover another
             ' move. The form background shows whose turn it is.
-            If listagrupwrogowych.Count > 0 Then
-            Else
+            If listagrupwrogowych.Count <= 0 Then
                 gracz = Not gracz
                 Me.BackColor = kolorgracza2
             End If
@@ -278,8 +274,7 @@ Public Class Form1
                     If listazlapaneGracz2.Contains(listagrupwrogowych(ty)(gr)) = False Then
                         listazlapaneGracz2.Add(listagrupwrogowych(ty)(gr))
                         listagrupwrogowych(ty)(gr).Enabled = False
-                        If listaKropekGracz1.IndexOf(listagrupwrogowych(ty)(gr)) = -1 Then
-                        Else
+                        If listaKropekGracz1.IndexOf(listagrupwrogowych(ty)(gr)) <> -1 Then
                             listaKropekGracz1.RemoveAt(listaKropekGracz1.IndexOf(listagrupwrogowych(ty)(gr)))
                             listaKropekGracz2.Add(listagrupwrogowych(ty)(gr))
                         End If
@@ -287,8 +282,7 @@ Public Class Form1
 
                 Next
             Next
-            If listagrupwrogowych.Count > 0 Then
-            Else
+            If listagrupwrogowych.Count <= 0 Then
                 gracz = Not gracz
                 Me.BackColor = kolorgracza1
             End If
@@ -396,7 +390,6 @@ Public Class Form1
                 If lista_punktow_od_ktorych_zaczyna_sie_rysowanie.Contains(listaLokalizacji(zmienna_szerokosci + 1)(zmienna_wysokosci - 1)) And listazlapanych.Contains(listaLokalizacji(zmienna_szerokosci + 1)(zmienna_wysokosci - 1)) = False Then
                     nastawienielinivector.Add(Tuple.Create(lista_punktow_od_ktorych_zaczyna_sie_rysowanie(i), listaLokalizacji(zmienna_szerokosci + 1)(zmienna_wysokosci - 1), kolor))
                 End If
-            Else
             End If
             '-----------------------------
         Next
@@ -570,8 +563,6 @@ Public Class Form1
                     If xx <> j And grupy(xx).Contains(panelek) Then
                         grupy(j).AddRange(grupy(xx))
                         grupy(xx).Clear()
-                    Else
-
                     End If
 
                 Next

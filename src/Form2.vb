@@ -83,8 +83,6 @@ Public Class Form2
                     ' as free points by kONIECGRY.
                     If i = -2 Or i = -1 Or j = -1 Or j = -2 Or i = szerokosc Or j = wysokosc Or i = szerokosc + 1 Or j = wysokosc + 1 Then
                         .Enabled = False
-                    Else
-
                     End If
 
                 End With
@@ -153,8 +151,6 @@ Public Class Form2
             For j = 0 To listaLokalizacji(i).Count - 1
                 If listaLokalizacji(i)(j).Enabled Then
                     punkty = punkty + 1
-                Else
-
                 End If
             Next
         Next
@@ -552,9 +548,7 @@ Public Class Form2
             If grupy.Count = 0 Then
                 Exit Do
             End If
-            If edycjazrobiona Then
-
-            Else
+            If Not edycjazrobiona Then
 
                 Exit Do
 

@@ -218,8 +218,6 @@ Public Class GraSieciowa
             For j = 0 To listaLokalizacji(i).Count - 1
                 If listaLokalizacji(i)(j).Name = teren Then
                     dana = listaLokalizacji(i)(j)
-                Else
-
                 End If
             Next
         Next
@@ -255,8 +253,6 @@ Public Class GraSieciowa
             For j = 0 To listaLokalizacji(i).Count - 1
                 If listaLokalizacji(i)(j).Name = teren Then
                     dana = listaLokalizacji(i)(j)
-                Else
-
                 End If
             Next
         Next
@@ -552,7 +548,6 @@ Public Class GraSieciowa
             For b = 0 To listaLokalizacji(a).Count - 1
                 If listaLokalizacji(a)(b).Enabled = True Then
                     sumaAktywnych = sumaAktywnych + 1
-                Else
                 End If
             Next
         Next
@@ -1104,7 +1099,6 @@ Public Class GraSieciowa
                 For j = 0 To listaLokalizacji(i).Count - 1
                     If listaLokalizacji(i)(j).Enabled = True Then
                         wybierzRandomowa.Add(listaLokalizacji(i)(j))
-                    Else
                     End If
                 Next
             Next
