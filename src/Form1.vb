@@ -424,7 +424,6 @@ Public Class Form1
     ''' returned.
     ''' </summary>
     Private Function Edycjagrup(ByRef listaprzeciwnika As List(Of DoubleBufferPanel), ByRef grupy As List(Of List(Of DoubleBufferPanel)), ByRef listaBrzegowa As List(Of DoubleBufferPanel), ByRef Listastrefowa As List(Of List(Of DoubleBufferPanel))) As List(Of List(Of DoubleBufferPanel))
-        Dim wolnistop As New List(Of DoubleBufferPanel)
         Do
             Dim flaga As Boolean = False
             ' Walks the groups backwards so RemoveAt(gr) never shifts a group this pass has not

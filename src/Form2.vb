@@ -462,7 +462,6 @@ Public Class Form2
     ''' groups are regions that reach the board edge.
     ''' </summary>
     Private Function Edycjagrup(ByRef listaprzeciwnika As List(Of DoubleBufferPanel), ByRef grupy As List(Of List(Of DoubleBufferPanel)), ByRef listaBrzegowa As List(Of DoubleBufferPanel), ByRef Listastrefowa As List(Of List(Of DoubleBufferPanel))) As List(Of List(Of DoubleBufferPanel))
-        Dim listaGrupyPodmieniona As New List(Of DoubleBufferPanel)
 
         Do While True
 

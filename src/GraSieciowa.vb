@@ -780,7 +780,6 @@ Public Class GraSieciowa
 
     Private Function Edycjagrup(ByRef listaprzeciwnika As List(Of DoubleBufferPanel), ByRef grupy As List(Of List(Of DoubleBufferPanel)), ByRef listaBrzegowa As List(Of DoubleBufferPanel), ByRef Listastrefowa As List(Of List(Of DoubleBufferPanel))) As List(Of List(Of DoubleBufferPanel))
         Dim zmianyPodczasPetli As Boolean = False
-        Dim listapustychW As New List(Of DoubleBufferPanel)
         While True
             zmianyPodczasPetli = False
             For gr = grupy.Count - 1 To 0 Step -1

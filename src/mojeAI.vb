@@ -138,8 +138,6 @@ Public Class mojeAI
                             'na sama koniec totala
 
                             Dim KoncowaLista As New List(Of DoubleBufferPanel)
-                            Dim N1 = 0
-                            Dim N2 = 0
                             ' Every Enabled cell is a legal move here. If no cell is Enabled,
                             ' KoncowaLista is empty and reading it throws.
                             For x = 0 To ListaWszystkichLokalizacji.Count - 1
@@ -376,7 +374,6 @@ Public Class mojeAI
             End If
         Next
 
-        '------CZESC 2 
         For x = 0 To listagrup.Count - 1
             ' Group x moves whole into the first group that shares a dot with it. That group is
             ' one not scanned yet, so the joining goes on from there.
@@ -723,7 +720,6 @@ Public Class mojeAI
     ''' </summary>
     Private Function PotencjalneOkrazenie(ByRef grupy As List(Of List(Of DoubleBufferPanel)), ByRef listaBrzegowa As List(Of DoubleBufferPanel), ByRef Listastrefowa As List(Of List(Of DoubleBufferPanel))) As List(Of List(Of DoubleBufferPanel)) ' bez strony nie okrazone bo latwo to chyba bedzie bypassowac
         'zwroci teraz mi gdy w grupie jest tylkoijedna mozliwosc
-        Dim listapotencjalnychokrazen As New List(Of DoubleBufferPanel)
         Do
             Dim zmiana As Boolean = False
             ' Walked backwards so that RemoveAt(x) leaves the groups still to be visited at their
